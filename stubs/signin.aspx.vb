@@ -1,0 +1,20 @@
+' Stand-in for the larger program's sign-in and passwords screens: puts the session values that the request
+' gives into the session, then shows ReturnUrl in a frame under a top-level openMyRadWindow.
+Public Class stubs_signin
+    Inherits System.Web.UI.Page
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        For Each name In {"UserID", "ScreenResolution", "UserCultureInfo", "CultureInfo", "FormsBasedAuthentication", "PassiveNode", "Delta Permissions Report",
+                          "PasswordListID", "PasswordFolderID", "PasswordID", "PasswordListPermissions", "NavigatedFromAdministration"}
+            If Request.QueryString(name) IsNot Nothing Then Session(name) = Request.QueryString(name)
+        Next
+        If Session("UserCultureInfo") Is Nothing Then Session("UserCultureInfo") = ""
+        If Session("CultureInfo") Is Nothing Then Session("CultureInfo") = "en-US"
+        If Session("ScreenResolution") Is Nothing Then Session("ScreenResolution") = "1920x1080"
+    End Sub
+
+    Protected Function ReturnUrl() As String
+        Return HttpUtility.HtmlAttributeEncode(If(Request.QueryString("ReturnUrl"), "/src/viewpasswordpermissions.aspx"))
+    End Function
+
+End Class
