@@ -16,7 +16,7 @@ function displayPopupMessage(message) { alert(message); }
 </script>
 </telerik:RadCodeBlock>
 <telerik:RadAjaxPanel ID="MainPanel" runat="server">
-<legend id="AD_UI1" runat="server">Active Directory Security Groups are listed with their members in Active Directory.</legend>
+<legend id="AD_UI1" runat="server">Active Directory groups are kept in Active Directory.</legend>
 <telerik:RadGrid ID="RadGrid1" runat="server">
 <MasterTableView DataKeyNames="PasswordACLID,Permissions,SecurityGroupID,ADSecurityGroup,UserID,UserSecurityGroup,AccessExpiresAt,AccessExpiresOnPasswordChange,ResetPasswordAccessExpires,SiteID">
 <Columns>

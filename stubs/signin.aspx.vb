@@ -3,10 +3,9 @@
 Public Class stubs_signin
     Inherits System.Web.UI.Page
 
-    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        For Each name In {"UserID", "ScreenResolution", "UserCultureInfo", "CultureInfo", "FormsBasedAuthentication", "PassiveNode", "Delta Permissions Report",
-                          "PasswordListID", "PasswordFolderID", "PasswordID", "PasswordListPermissions", "NavigatedFromAdministration"}
-            If Request.QueryString(name) IsNot Nothing Then Session(name) = Request.QueryString(name)
+    Protected Sub Page_Load(sender As Object, e As System.EventArgs) Handles Me.Load
+        For Each name As String In Request.QueryString
+            Session(name) = Request.QueryString(name)
         Next
         If Session("UserCultureInfo") Is Nothing Then Session("UserCultureInfo") = ""
         If Session("CultureInfo") Is Nothing Then Session("CultureInfo") = "en-US"
