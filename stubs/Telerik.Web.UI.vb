@@ -1,6 +1,7 @@
 ' Stand-in for Telerik UI for ASP.NET AJAX (Telerik.Web.UI), a commercial library that no registry here serves:
 ' only the members that the permissions page and its markup use, built on plain ASP.NET controls.
 Namespace Telerik.Web.UI
+
 Public Class RadScriptManager
     Inherits ScriptManager
 End Class
