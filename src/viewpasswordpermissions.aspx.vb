@@ -159,7 +159,7 @@ Partial Class passwords_Shared_viewpasswordpermissions
 
         If TypeOf (e.Item) Is Telerik.Web.UI.GridDataItem Then
             Dim RadMenu1 As RadMenu = CType(e.Item.FindControl("RadMenu1"), RadMenu)
-            Dim AddedBy As String
+            Dim ADSecurityGroup As String
             Dim PasswordACLID As String
             Dim Permissions As String
             Dim SecurityGroupID As String
@@ -175,7 +175,7 @@ Partial Class passwords_Shared_viewpasswordpermissions
             PasswordACLID = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("PasswordACLID").ToString()
             Permissions = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Permissions").ToString()
             SecurityGroupID = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("SecurityGroupID").ToString()
-            AddedBy = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("ADSecurityGroup").ToString()
+            ADSecurityGroup = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("ADSecurityGroup").ToString()
             UserID = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("UserID").ToString()
             PasswordListID = Session("PasswordListID")
             UserSecurityGroup = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("UserSecurityGroup").ToString()
@@ -191,7 +191,7 @@ Partial Class passwords_Shared_viewpasswordpermissions
 
             Else
 
-                If AddedBy = "True" Then
+                If ADSecurityGroup = "True" Then
 
                     TypeOfAccount = "Active Directory Security Group"
 
@@ -212,7 +212,7 @@ Partial Class passwords_Shared_viewpasswordpermissions
 
             If SecurityGroupID <> "" Then
 
-                If (AddedBy = "True") Then
+                If (ADSecurityGroup = "True") Then
                     RadMenu1.FindItemByText("View Active Directory Security Group Membership").Visible = True
                 Else
                     RadMenu1.FindItemByText("View Local Security Group Membership").Visible = True
