@@ -52,16 +52,16 @@ Partial Class passwords_Shared_viewpasswordpermissions
         Dim rawArgs As String = e.Item.Value.ToString
         Dim commandArgs() As String = rawArgs.Split("¿"c)
         Dim strCustomScript As String
-        Dim strFilename As String = ""
+        Dim strPermissions As String = ""
         Dim dt As New DataTable
 
         Select Case e.Item.Text
 
             Case "Change Access to 'View'"
-                strFilename = "V"
+                strPermissions = "V"
 
             Case "Change Access to 'Modify'"
-                strFilename = "M"
+                strPermissions = "M"
 
             Case "View Local Security Group Membership"
 
@@ -134,13 +134,13 @@ Partial Class passwords_Shared_viewpasswordpermissions
             Select Case theType
 
                 Case "User Account"
-                    Password.ModifyPasswordAccess(commandArgs(0), "User Account", commandArgs(2), Session("PasswordListID"), Session("PasswordList"), Session("PasswordID"), Session("Title"), "", strFilename)
+                    Password.ModifyPasswordAccess(commandArgs(0), "User Account", commandArgs(2), Session("PasswordListID"), Session("PasswordList"), Session("PasswordID"), Session("Title"), "", strPermissions)
 
                 Case "Active Directory Security Group"
-                    Password.ModifyPasswordAccess(commandArgs(0), "Active Directory Security Group", commandArgs(1), Session("PasswordListID"), Session("PasswordList"), Session("PasswordID"), Session("Title"), commandArgs(4), strFilename)
+                    Password.ModifyPasswordAccess(commandArgs(0), "Active Directory Security Group", commandArgs(1), Session("PasswordListID"), Session("PasswordList"), Session("PasswordID"), Session("Title"), commandArgs(4), strPermissions)
 
                 Case "Local Security Group"
-                    Password.ModifyPasswordAccess(commandArgs(0), "Local Security Group", commandArgs(1), Session("PasswordListID"), Session("PasswordList"), Session("PasswordID"), Session("Title"), commandArgs(4), strFilename)
+                    Password.ModifyPasswordAccess(commandArgs(0), "Local Security Group", commandArgs(1), Session("PasswordListID"), Session("PasswordList"), Session("PasswordID"), Session("Title"), commandArgs(4), strPermissions)
 
             End Select
 
