@@ -49,8 +49,7 @@ Partial Class passwords_Shared_viewpasswordpermissions
     End Sub
 
     Protected Sub RadMenu1_ItemClick(ByVal sender As Object, ByVal e As Telerik.Web.UI.RadMenuEventArgs)
-        Dim rawArgs As String = e.Item.Value.ToString
-        Dim commandArgs() As String = rawArgs.Split("¿"c)
+        Dim commandArgs() As String = e.Item.Value.Split("¿"c)
         Dim strCustomScript As String
         Dim strPermissions As String = ""
         Dim dt As New DataTable
@@ -70,7 +69,7 @@ Partial Class passwords_Shared_viewpasswordpermissions
                 Dim strUrl = "/passwords/shared/viewsecuritygroupmembership.aspx?SecurityGroupName=" & Server.UrlEncode(commandArgs(4)) & "&MemberType=" & commandArgs(3)
                 Dim windowProperties = "top.openMyRadWindow('" & strUrl & "', 450, 550);"
 
-                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "OpenWindow", windowProperties.ToString, True)
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "OpenWindow", windowProperties, True)
 
                 RadGrid1.Rebind()
 
@@ -85,7 +84,7 @@ Partial Class passwords_Shared_viewpasswordpermissions
                 Session("ResetPasswordAccessExpires") = commandArgs(7)
 
                 strCustomScript = "top.openMyRadWindow('/passwords/shared/edittbapassword.aspx', 520, 590);"
-                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "OpenWindow", strCustomScript.ToString, True)
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "OpenWindow", strCustomScript, True)
 
             Case "View Active Directory Security Group Membership"
                 Session("SecurityGroupID") = commandArgs(1)
@@ -93,7 +92,7 @@ Partial Class passwords_Shared_viewpasswordpermissions
                 Dim strUrl = "/passwords/shared/viewsecuritygroupmembership.aspx?SecurityGroupName=" & Server.UrlEncode(commandArgs(4)) & "&MemberType=" & commandArgs(3)
                 Dim windowProperties = "top.openMyRadWindow('" & strUrl & "', 450, 550);"
 
-                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "OpenWindow", windowProperties.ToString, True)
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "OpenWindow", windowProperties, True)
 
                 RadGrid1.Rebind()
 
@@ -101,7 +100,7 @@ Partial Class passwords_Shared_viewpasswordpermissions
                 Session("PasswordACLID") = commandArgs(0)
 
                 strCustomScript = "top.openMyRadWindow('/passwords/shared/updateaccessnotes.aspx?UpdateFor=Password', 620, 540);"
-                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "OpenWindow", strCustomScript.ToString, True)
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "OpenWindow", strCustomScript, True)
 
             Case "Remove Access"
 
@@ -129,9 +128,7 @@ Partial Class passwords_Shared_viewpasswordpermissions
                 dt = Password.QueryPasswordsACL(Session("PasswordID"), Session("PasswordListID"))
             End If
 
-            Dim theType As String = commandArgs(3)
-
-            Select Case theType
+            Select Case commandArgs(3)
 
                 Case "User Account"
                     Password.ModifyPasswordAccess(commandArgs(0), "User Account", commandArgs(2), Session("PasswordListID"), Session("PasswordList"), Session("PasswordID"), Session("Title"), "", strPermissions)
@@ -172,18 +169,18 @@ Partial Class passwords_Shared_viewpasswordpermissions
             Dim TypeOfAccount As String
             Dim SiteID As String
 
-            PasswordACLID = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("PasswordACLID").ToString()
-            Permissions = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Permissions").ToString()
-            SecurityGroupID = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("SecurityGroupID").ToString()
-            ADSecurityGroup = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("ADSecurityGroup").ToString()
-            UserID = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("UserID").ToString()
+            PasswordACLID = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("PasswordACLID").ToString()
+            Permissions = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Permissions").ToString()
+            SecurityGroupID = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("SecurityGroupID").ToString()
+            ADSecurityGroup = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("ADSecurityGroup").ToString()
+            UserID = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("UserID").ToString()
             PasswordListID = Session("PasswordListID")
-            UserSecurityGroup = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("UserSecurityGroup").ToString()
-            AccessExpiresAt = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("AccessExpiresAt").ToString()
-            AccessExpiresOnPasswordChange = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("AccessExpiresOnPasswordChange").ToString()
-            ResetPasswordAccessExpires = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("ResetPasswordAccessExpires").ToString()
+            UserSecurityGroup = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("UserSecurityGroup").ToString()
+            AccessExpiresAt = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("AccessExpiresAt").ToString()
+            AccessExpiresOnPasswordChange = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("AccessExpiresOnPasswordChange").ToString()
+            ResetPasswordAccessExpires = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("ResetPasswordAccessExpires").ToString()
             TypeOfAccount = ""
-            SiteID = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("SiteID").ToString()
+            SiteID = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("SiteID").ToString()
 
             If UserID <> "" Then
 
@@ -236,7 +233,7 @@ Partial Class passwords_Shared_viewpasswordpermissions
 
                 Dim expiresAtImage As System.Web.UI.WebControls.Image = DirectCast(dataBoundItem("AccessExpiresAt").FindControl("ExpiresAtImage"), System.Web.UI.WebControls.Image)
 
-                If DirectCast(dataBoundItem.GetDataKeyValue("AccessExpiresAt"), Object).ToString() <> "" Then
+                If dataBoundItem.GetDataKeyValue("AccessExpiresAt").ToString() <> "" Then
                     If Session("UserCultureInfo").ToString() <> "" Then
                         Dim dateFormat As DateTimeFormatInfo = New CultureInfo(Session("UserCultureInfo").ToString(), False).DateTimeFormat
                         expiresAtImage.ToolTip = "Access will expire at " & (String.Format("{0:" & dateFormat.ShortDatePattern & " " & dateFormat.ShortTimePattern & "}", CType(dataBoundItem.GetDataKeyValue("AccessExpiresAt"), DateTime)))
@@ -315,7 +312,7 @@ Partial Class passwords_Shared_viewpasswordpermissions
         ' reset controls
         GridActionsComboBox.SelectedValue = "Grid Layout Actions..."
         strCustomScript = "displayPopupMessage('Grid Settings Successfully Saved.');"
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", strCustomScript.ToString, True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", strCustomScript, True)
 
     End Sub
 
